@@ -135,7 +135,16 @@ Public Class Form1
         slot = cmbSlot2.Text
         doChannel = txtDOChannel2.Text
         diChannel = txtDIChannel2.Text
+        value = 0
         fSuccess = PACNET.PAC_IO.ReadDIO(0, slot, diChannel, doChannel, value, flag)
+
+        If fSuccess = False Then
+            Dim dwError As UInt32
+
+            dwError = PACNET.ErrHandling.GetLastError()
+            MessageBox.Show(CType(dwError, PACNET.ErrCode).ToString & _
+                        Constants.vbLf & "Error Code: 0x" + dwError.ToString("X"))
+        End If
 
         txtDIValue2.Text = value.ToString("X")
 
@@ -263,8 +272,16 @@ Public Class Form1
         doChannel = txtDOChannel2.Text
         diChannel = txtDIChannel2.Text
 
+        value = 0
         fSuccess = PACNET.PAC_IO.ReadDIO(0, slot, diChannel, doChannel, value, flag)
 
+        If fSuccess = False Then
+            Dim dwError As UInt32
+
+            dwError = PACNET.ErrHandling.GetLastError()
+            MessageBox.Show(CType(dwError, PACNET.ErrCode).ToString & _
+                        Constants.vbLf & "Error Code: 0x" + dwError.ToString("X"))
+        End If
 
         txtDIValue2.Text = value.ToString("X")
     End Sub

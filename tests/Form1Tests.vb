@@ -119,6 +119,15 @@ Public Class Form1Tests
 
             Find(Of ComboBox)(form, "cmbSlot2").Text = "8"
             Assert.Equal({expected, expected}, ClickCollectingMessages(form, "Button2"))
+
+            ' A failed 8k read is reported and doesn't show the 87k module's inputs as its own.
+            Find(Of ComboBox)(form, "cmbSlot").Text = "0"
+            Assert.Equal({expected}, ClickCollectingMessages(form, "btnWrite"))
+            For Each button In {"btnRead", "Button1"}
+                Find(Of TextBox)(form, "txtDIValue2").Text = ""
+                Assert.Equal({expected}, ClickCollectingMessages(form, button))
+                Assert.Equal({"A5", "0"}, Shown(form))
+            Next
         End Using
     End Sub
 
