@@ -8,7 +8,7 @@ Public Class Form1
     ''' Writes the hex value from each panel to its module's outputs, the 87k module over a serial
     ''' handle and then the 8k module. A failure on the first still lets the second run.
     ''' </summary>
-    Private Sub btnWrite_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnWrite.Click
+    Private Sub btnWrite_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnWrite.Click
         Dim slot As Integer
         Dim channel As Integer
         Dim value As UInt32
