@@ -54,9 +54,9 @@ Partial Class Form1
         Me.cmbSlot2 = New System.Windows.Forms.ComboBox
         Me.Label10 = New System.Windows.Forms.Label
         Me.textBox2 = New System.Windows.Forms.TextBox
-        Me.Button1 = New System.Windows.Forms.Button
-        Me.Button2 = New System.Windows.Forms.Button
-        Me.Button3 = New System.Windows.Forms.Button
+        Me.btnReadMF = New System.Windows.Forms.Button
+        Me.btnClearMF = New System.Windows.Forms.Button
+        Me.btnWriteMF = New System.Windows.Forms.Button
         Me.Panel1.SuspendLayout()
         Me.Panel3.SuspendLayout()
         Me.Panel2.SuspendLayout()
@@ -382,35 +382,35 @@ Partial Class Form1
         Me.textBox2.TabIndex = 18
         Me.textBox2.Text = resources.GetString("textBox2.Text")
         '
-        'Button1
+        'btnReadMF
         '
-        Me.Button1.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
-        Me.Button1.ForeColor = System.Drawing.Color.Blue
-        Me.Button1.Location = New System.Drawing.Point(432, 492)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(144, 39)
-        Me.Button1.TabIndex = 21
-        Me.Button1.Text = "Read DI_MF"
+        Me.btnReadMF.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
+        Me.btnReadMF.ForeColor = System.Drawing.Color.Blue
+        Me.btnReadMF.Location = New System.Drawing.Point(432, 492)
+        Me.btnReadMF.Name = "btnReadMF"
+        Me.btnReadMF.Size = New System.Drawing.Size(144, 39)
+        Me.btnReadMF.TabIndex = 21
+        Me.btnReadMF.Text = "Read DI_MF"
         '
-        'Button2
+        'btnClearMF
         '
-        Me.Button2.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
-        Me.Button2.ForeColor = System.Drawing.Color.Blue
-        Me.Button2.Location = New System.Drawing.Point(582, 437)
-        Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(144, 39)
-        Me.Button2.TabIndex = 20
-        Me.Button2.Text = "Clear_MF"
+        Me.btnClearMF.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
+        Me.btnClearMF.ForeColor = System.Drawing.Color.Blue
+        Me.btnClearMF.Location = New System.Drawing.Point(582, 437)
+        Me.btnClearMF.Name = "btnClearMF"
+        Me.btnClearMF.Size = New System.Drawing.Size(144, 39)
+        Me.btnClearMF.TabIndex = 20
+        Me.btnClearMF.Text = "Clear_MF"
         '
-        'Button3
+        'btnWriteMF
         '
-        Me.Button3.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
-        Me.Button3.ForeColor = System.Drawing.Color.Blue
-        Me.Button3.Location = New System.Drawing.Point(432, 437)
-        Me.Button3.Name = "Button3"
-        Me.Button3.Size = New System.Drawing.Size(144, 39)
-        Me.Button3.TabIndex = 19
-        Me.Button3.Text = "Write DO_MF"
+        Me.btnWriteMF.Font = New System.Drawing.Font("Tahoma", 14.0!, System.Drawing.FontStyle.Regular)
+        Me.btnWriteMF.ForeColor = System.Drawing.Color.Blue
+        Me.btnWriteMF.Location = New System.Drawing.Point(432, 437)
+        Me.btnWriteMF.Name = "btnWriteMF"
+        Me.btnWriteMF.Size = New System.Drawing.Size(144, 39)
+        Me.btnWriteMF.TabIndex = 19
+        Me.btnWriteMF.Text = "Write DO_MF"
         '
         'Form1
         '
@@ -418,9 +418,9 @@ Partial Class Form1
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
         Me.AutoScroll = True
         Me.ClientSize = New System.Drawing.Size(942, 544)
-        Me.Controls.Add(Me.Button1)
-        Me.Controls.Add(Me.Button2)
-        Me.Controls.Add(Me.Button3)
+        Me.Controls.Add(Me.btnReadMF)
+        Me.Controls.Add(Me.btnClearMF)
+        Me.Controls.Add(Me.btnWriteMF)
         Me.Controls.Add(Me.textBox2)
         Me.Controls.Add(Me.btnRead)
         Me.Controls.Add(Me.btnClear)
@@ -474,8 +474,8 @@ Partial Class Form1
     Friend WithEvents Label11 As System.Windows.Forms.Label
     Friend WithEvents Label12 As System.Windows.Forms.Label
     Private WithEvents textBox2 As System.Windows.Forms.TextBox
-    Friend WithEvents Button1 As System.Windows.Forms.Button
-    Friend WithEvents Button2 As System.Windows.Forms.Button
-    Friend WithEvents Button3 As System.Windows.Forms.Button
+    Friend WithEvents btnReadMF As System.Windows.Forms.Button
+    Friend WithEvents btnClearMF As System.Windows.Forms.Button
+    Friend WithEvents btnWriteMF As System.Windows.Forms.Button
 
 End Class

@@ -155,7 +155,7 @@ Public Class Form1
     ''' Multi-function write. Only the 87k module uses WriteDO_MF, and the 8k module still gets
     ''' plain WriteDO.
     ''' </summary>
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+    Private Sub btnWriteMF_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnWriteMF.Click
 
         Dim slot As Integer
         Dim channel As Integer
@@ -197,9 +197,9 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Multi-function clear, writing 0 to the same modules in the same way as Button3.
+    ''' Multi-function clear, writing 0 to the same modules in the same way as btnWriteMF.
     ''' </summary>
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub btnClearMF_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClearMF.Click
 
         Dim slot As Integer
         Dim channel As Integer
@@ -238,7 +238,7 @@ Public Class Form1
     ''' <summary>
     ''' Multi-function read for the 87k module. The 8k module is still read with plain ReadDIO.
     ''' </summary>
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub btnReadMF_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReadMF.Click
 
         Dim slot As Integer
         Dim doChannel As Integer

@@ -97,12 +97,12 @@ Public Class Form1Tests
     Public Sub MultiFunctionButtons_WriteClearAndRead()
         Using form = ShowForm("5", "6")
             Type(form, "5A", "C3")
-            Click(form, "Button3")
-            Click(form, "Button1")
+            Click(form, "btnWriteMF")
+            Click(form, "btnReadMF")
             Assert.Equal({"5A", "C3"}, Shown(form))
 
-            Click(form, "Button2")
-            Click(form, "Button1")
+            Click(form, "btnClearMF")
+            Click(form, "btnReadMF")
             Assert.Equal({"0", "0"}, Shown(form))
         End Using
     End Sub
@@ -118,12 +118,12 @@ Public Class Form1Tests
             Assert.Equal("7E", Shown(form)(1))
 
             Find(Of ComboBox)(form, "cmbSlot2").Text = "8"
-            Assert.Equal({expected, expected}, ClickCollectingMessages(form, "Button2"))
+            Assert.Equal({expected, expected}, ClickCollectingMessages(form, "btnClearMF"))
 
             ' A failed 8k read is reported and doesn't show the 87k module's inputs as its own.
             Find(Of ComboBox)(form, "cmbSlot").Text = "0"
             Assert.Equal({expected}, ClickCollectingMessages(form, "btnWrite"))
-            For Each button In {"btnRead", "Button1"}
+            For Each button In {"btnRead", "btnReadMF"}
                 Find(Of TextBox)(form, "txtDIValue2").Text = ""
                 Assert.Equal({expected}, ClickCollectingMessages(form, button))
                 Assert.Equal({"A5", "0"}, Shown(form))
